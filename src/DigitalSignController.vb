@@ -3031,6 +3031,15 @@ Module DigitalSignController
   End Enum
 
   ''' <summary>
+  ''' Panel border from the settings. ThinLine (1) is the one the program may draw itself.
+  ''' </summary>
+  Public Enum enBorderStyle
+    Empty = 0
+    ThinLine = 1
+    ThreeD = 2
+  End Enum
+
+  ''' <summary>
   ''' A coordinate or size. Value is a percentage of the containing area or a pixel count, depending
   ''' on Units.
   ''' </summary>

@@ -395,6 +395,16 @@ Public Class FrmMain
         'resume this timer
         tmrFileChanges.Enabled = True
     End Sub
+    ''' <summary>
+    ''' Shows the trial notice over the client area while gTrial is True. The callers only create it,
+    ''' so the notice is shown, kept on the window and refreshed here.
+    ''' </summary>
+    Private Sub tmrTrialMessage_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If gFrmTrialMessage Is Nothing Then gFrmTrialMessage = New FrmTrialMessage
+        gFrmTrialMessage.Bounds = Me.RectangleToScreen(Me.ClientRectangle)
+        If Not gFrmTrialMessage.Visible Then gFrmTrialMessage.Show(Me)
+        gFrmTrialMessage.Refresh()
+    End Sub
     Private Sub tsmiExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiExit.Click
         End
     End Sub

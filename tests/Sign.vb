@@ -1,0 +1,66 @@
+' Starts the sign the way the program does, on files written to a fresh folder in the program folder.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Module Sign
+    Public Dir As String     ' the test's folder, relative to gProgDir, ending in "\"
+    Public FullDir As String ' the same folder as a path of this machine
+
+    ''' <summary>Makes a fresh folder for the test's files.</summary>
+    Sub NewFolder()
+        Dim name As String = "t" & Path.GetRandomFileName().Replace(".", "")
+        Dir = name & "\"
+        FullDir = Path.Combine(My.Application.Info.DirectoryPath, name)
+        Directory.CreateDirectory(FullDir)
+    End Sub
+
+    Sub WriteFile(ByVal name As String, ByVal text As String)
+        File.WriteAllText(Path.Combine(FullDir, name), text)
+    End Sub
+
+    ''' <summary>Settings with the given panels, written as s.xml.</summary>
+    Function Settings(ByVal panels As String, Optional ByVal extra As String = "") As String
+        Return "<DigitalSignControllerSettings><Description>test</Description>" & extra &
+            "<ProgramWindow><State>Normal</State><Position><Left units=""pixels"">0</Left><Top units=""pixels"">0</Top>" &
+            "<Width units=""pixels"">800</Width><Height units=""pixels"">600</Height></Position></ProgramWindow>" &
+            "<Panels>" & panels & "</Panels></DigitalSignControllerSettings>"
+    End Function
+
+    ''' <summary>Writes the settings and shows FrmMain as the program does (Load, then Shown).</summary>
+    Function Start(ByVal panels As String, Optional ByVal args As String = "", Optional ByVal extra As String = "") As FrmMain
+        If FullDir Is Nothing OrElse Not Directory.Exists(FullDir) Then NewFolder()
+        WriteFile("s.xml", Settings(panels, extra))
+        gCommandLine = "SettingsFile=" & Dir & "s.xml " & args
+        Dim f As New FrmMain
+        f.Show()
+        Pump(300)
+        Return f
+    End Function
+
+    Sub Pump(ByVal milliseconds As Integer)
+        Dim until As Date = Now.AddMilliseconds(milliseconds)
+        Do
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop While Now < until
+    End Sub
+
+    ''' <summary>Pumps until the condition holds or the time runs out.</summary>
+    Function WaitFor(ByVal condition As Func(Of Boolean), ByVal milliseconds As Integer) As Boolean
+        Dim until As Date = Now.AddMilliseconds(milliseconds)
+        Do Until condition()
+            If Now > until Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return True
+    End Function
+
+    Sub Close(ByVal f As FrmMain)
+        f.tmrTrialMessage.Enabled = False
+        f.RemoveAllPanels()
+        If gFrmTrialMessage IsNot Nothing Then gFrmTrialMessage.Dispose()
+        gFrmTrialMessage = Nothing
+        f.Dispose()
+        FullDir = Nothing
+    End Sub
+End Module
