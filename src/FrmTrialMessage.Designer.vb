@@ -32,6 +32,7 @@ Partial Class FrmTrialMessage
         Me.pnlNotice.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.pnlNotice.Controls.Add(Me.pbBadge)
         Me.pnlNotice.Controls.Add(Me.lblTrial)
+        Me.pnlNotice.Location = New System.Drawing.Point(0, 0)
         Me.pnlNotice.Name = "pnlNotice"
         Me.pnlNotice.Size = New System.Drawing.Size(380, 100)
         '
@@ -54,7 +55,7 @@ Partial Class FrmTrialMessage
         '
         'FrmTrialMessage
         '
-        Me.ClientSize = New System.Drawing.Size(400, 300)
+        Me.ClientSize = New System.Drawing.Size(380, 100)
         Me.ControlBox = False
         Me.Controls.Add(Me.pnlNotice)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
