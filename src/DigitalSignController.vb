@@ -2921,7 +2921,8 @@ Module DigitalSignController
     Dim sFullName As String = MakeFullPath(gProgDir, FileName)
     Dim objBitmap As Bitmap
     Try
-      objBitmap = New Bitmap(sFullName)
+      ' The bytes are read through managed IO, which maps "\" paths under Mono; GDI+ does not.
+      objBitmap = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(sFullName)))
     Catch
       objBitmap = Nothing
     End Try
@@ -2947,12 +2948,14 @@ Module DigitalSignController
   ''' <summary>
   ''' Examples with gProgDir C:\P\: "" gives C:\P\, and "img" gives C:\P\img\ (no dot, so it is
   ''' treated as a folder). "img\a.png" gives C:\P\img\a.png, "\x\a.png" gives C:\x\a.png, and
-  ''' ":\a.png" gives C:\a.png. \\server\a.png and D:\a.png are unchanged.
+  ''' ":\a.png" gives C:\a.png. \\server\a.png, D:\a.png and /srv/a.png are unchanged.
   ''' </summary>
   Public Function MakeFullPath(ByVal sProgDir As String, ByVal sPath As String) As String
     Dim sText As String = Trim(sPath)
     If sText.Length = 0 Then
       sText = sProgDir
+    ElseIf Left(sText, 1) = "/" Then
+      'a path that is already absolute on this machine stays as it is
     Else
       'a name without an extension is a directory
       If (Not (Right(sText, 1) = ":") And Not (Right(sText, 1) = "\")) AndAlso InStr(sText, ".") = 0 Then

@@ -17,6 +17,12 @@ Module Sign
         File.WriteAllText(Path.Combine(FullDir, name), text)
     End Sub
 
+    Sub WritePicture(ByVal name As String, ByVal width As Integer, ByVal height As Integer)
+        Using b As New Bitmap(width, height)
+            b.Save(Path.Combine(FullDir, name), Imaging.ImageFormat.Png)
+        End Using
+    End Sub
+
     ''' <summary>Settings with the given panels, written as s.xml.</summary>
     Function Settings(ByVal panels As String, Optional ByVal extra As String = "") As String
         Return "<DigitalSignControllerSettings><Description>test</Description>" & extra &
