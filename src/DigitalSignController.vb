@@ -1253,8 +1253,10 @@ Module DigitalSignController
                       With My.Computer.FileSystem.GetFileInfo(gPanelSettings(j).InputFile)
                         ' The Archive attribute serves as the changed flag, because Windows sets
                         ' it when the file is written. It is cleared before reading, so a write
-                        ' during the read sets it again and is seen on the next tick.
-                        If (.Attributes And IO.FileAttributes.Archive) <> 0 Then
+                        ' during the read sets it again and is seen on the next tick. Where no
+                        ' file carries it (Linux), a write time other than the cached one does.
+                        dFileTimeStamp = .LastWriteTime
+                        If (.Attributes And IO.FileAttributes.Archive) <> 0 OrElse dFileTimeStamp <> gCachedFiles(iCachedFile).LastTimeStamp Then
                           .Attributes = .Attributes And Not IO.FileAttributes.Archive
                           Try
                             gCachedFiles(iCachedFile).FileText = My.Computer.FileSystem.ReadAllText(gCachedFiles(iCachedFile).FileName)
@@ -1612,6 +1614,10 @@ Module DigitalSignController
 
             End If
 
+            ' The previous result carries a type marker; it is dropped so that results chain left to
+            ' right.
+            If s1.Substring(0, 1) < " " Then s1 = s1.Substring(1)
+
             'if either operand is marked as text, treat the operator as a string operator.
             If (chOp = Chr(27)) Or (sNumberQ1 = Chr(27)) Then
 
@@ -1902,7 +1908,7 @@ Module DigitalSignController
           Select Case sDimsStr3
             Case "R"
               If sSectionText.Length > lDim Then
-                sSectionText = sSectionText.Substring(sSectionText.Length - lDim - 1, lDim)
+                sSectionText = sSectionText.Substring(sSectionText.Length - lDim, lDim)
               Else
                 sSectionText = sSectionText.PadLeft(KPCInt(sDimsStr2))
               End If
@@ -1943,8 +1949,7 @@ Module DigitalSignController
         '{} encloses ascii characters.  The encoded number is between the {}
         lPos1 = InStr(2, sTemp, "}")
         If lPos1 > 0 Then
-          sSectionText = CalcKSDataportFormula(FileText, HeaderSectionText, _
-                LineItemSectionText, Mid(sTemp, 1, lPos1))
+          sSectionText = ParseAsciiCodes(Mid(sTemp, 1, lPos1))
           strValue = strValue & Chr(30) & Chr(27) & sSectionText
         End If
         If sTemp.Length > lPos1 Then
@@ -2380,7 +2385,7 @@ Module DigitalSignController
       finish = InStr(start, FileText, vbCrLf & "[", CompareMethod.Binary)
       If (finish = 0) Then
         'if no new section take from here to the end of the file
-        finish = FileText.Length + 2
+        finish = FileText.Length + 3
       End If
 
       ' Two characters are dropped before the next section's CRLF, which removes the CRLF of the
@@ -2413,7 +2418,7 @@ Module DigitalSignController
       finish = InStr(start, FileText, vbCrLf, CompareMethod.Binary)
       If finish = 0 Then
         'if no end of line make it the rest of the file
-        finish = FileText.Length
+        finish = FileText.Length + 1
       End If
       If finish > start Then
         Return FileText.Substring(start - 1, finish - start)
