@@ -61,6 +61,30 @@ Module Sign
         Return True
     End Function
 
+    ''' <summary>
+    ''' Runs trigger, which opens a modal box of type T (the newest one shown); act works it and must
+    ''' close it. A failing act closes the box and fails the test.
+    ''' </summary>
+    Sub WithDialog(Of T As Form)(ByVal trigger As Action, ByVal act As Action(Of T))
+        Dim failure As Exception = Nothing
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   Dim box = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(x) x.Modal AndAlso x.Visible)
+                                   If box Is Nothing Then Return
+                                   timer.Stop()
+                                   Try
+                                       act(box)
+                                   Catch ex As Exception
+                                       failure = ex
+                                       box.Close()
+                                   End Try
+                               End Sub
+        timer.Start()
+        trigger()
+        timer.Dispose()
+        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
+    End Sub
+
     Sub Close(ByVal f As FrmMain)
         f.tmrTrialMessage.Enabled = False
         f.RemoveAllPanels()
