@@ -24,17 +24,20 @@ Module Sign
     End Sub
 
     ''' <summary>Settings with the given panels, written as s.xml.</summary>
-    Function Settings(ByVal panels As String, Optional ByVal extra As String = "") As String
+    Function Settings(ByVal panels As String, Optional ByVal extra As String = "", Optional ByVal window As String = Nothing) As String
+        If window Is Nothing Then
+            window = "<State>Normal</State><Position><Left units=""pixels"">0</Left><Top units=""pixels"">0</Top>" &
+                "<Width units=""pixels"">800</Width><Height units=""pixels"">600</Height></Position>"
+        End If
         Return "<DigitalSignControllerSettings><Description>test</Description>" & extra &
-            "<ProgramWindow><State>Normal</State><Position><Left units=""pixels"">0</Left><Top units=""pixels"">0</Top>" &
-            "<Width units=""pixels"">800</Width><Height units=""pixels"">600</Height></Position></ProgramWindow>" &
-            "<Panels>" & panels & "</Panels></DigitalSignControllerSettings>"
+            "<ProgramWindow>" & window & "</ProgramWindow><Panels>" & panels & "</Panels></DigitalSignControllerSettings>"
     End Function
 
     ''' <summary>Writes the settings and shows FrmMain as the program does (Load, then Shown).</summary>
-    Function Start(ByVal panels As String, Optional ByVal args As String = "", Optional ByVal extra As String = "") As FrmMain
+    Function Start(ByVal panels As String, Optional ByVal args As String = "", Optional ByVal extra As String = "",
+                   Optional ByVal window As String = Nothing) As FrmMain
         If FullDir Is Nothing OrElse Not Directory.Exists(FullDir) Then NewFolder()
-        WriteFile("s.xml", Settings(panels, extra))
+        WriteFile("s.xml", Settings(panels, extra, window))
         gCommandLine = "SettingsFile=" & Dir & "s.xml " & args
         Dim f As New FrmMain
         f.Show()
@@ -65,11 +68,11 @@ Module Sign
     ''' Runs trigger, which opens a modal box of type T (the newest one shown); act works it and must
     ''' close it. A failing act closes the box and fails the test.
     ''' </summary>
-    Sub WithDialog(Of T As Form)(ByVal trigger As Action, ByVal act As Action(Of T))
+    Sub WithDialog(Of T As Form)(ByVal trigger As Action, ByVal act As Action(Of T), Optional ByVal typeName As String = Nothing)
         Dim failure As Exception = Nothing
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
-                                   Dim box = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(x) x.Modal AndAlso x.Visible)
+                                   Dim box = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(x) x.Modal AndAlso x.Visible AndAlso (typeName Is Nothing OrElse x.GetType().Name = typeName))
                                    If box Is Nothing Then Return
                                    timer.Stop()
                                    Try
@@ -84,6 +87,16 @@ Module Sign
         timer.Dispose()
         If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
     End Sub
+
+    ''' <summary>Runs trigger, which shows a message box; answers it and returns its text.</summary>
+    Function MessageBoxText(ByVal trigger As Action, Optional ByVal answer As DialogResult = DialogResult.No) As String
+        Dim text As String = Nothing
+        WithDialog(Of Form)(trigger, Sub(box)
+                                         text = CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+                                         box.DialogResult = answer
+                                     End Sub, "MessageBoxForm")
+        Return text
+    End Function
 
     Sub Close(ByVal f As FrmMain)
         f.tmrTrialMessage.Enabled = False
