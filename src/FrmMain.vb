@@ -372,7 +372,8 @@ Public Class FrmMain
         If gTrial = True Then
             Application.DoEvents()
             gFrmTrialMessage = New FrmTrialMessage
-            ' The trial overlay covers the form's client area, converted to screen coordinates.
+            ' The trial notice is given the form's client area, converted to screen coordinates, and
+            ' centres itself in it.
             gFrmTrialMessage.Bounds = Me.RectangleToScreen(Me.ClientRectangle)
             Application.DoEvents()
 
