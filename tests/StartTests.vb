@@ -46,4 +46,19 @@ Public Class StartTests
             Sign.Close(f)
         End Try
     End Sub
+
+    <Fact>
+    Sub TrialNoticeShowsInTheMiddleOfTheWindow()
+        Sign.NewFolder()
+        Dim f = Sign.Start("<Panel Type=""KSDataPort""></Panel>")
+        Try
+            Assert.True(Sign.WaitFor(Function() gFrmTrialMessage IsNot Nothing AndAlso gFrmTrialMessage.Visible, 4000))
+            Dim area = f.RectangleToScreen(f.ClientRectangle), notice = gFrmTrialMessage.Bounds
+            Assert.True(area.Contains(notice) AndAlso notice.Width < area.Width AndAlso notice.Height < area.Height)
+            Assert.InRange(notice.Left + notice.Width \ 2 - (area.Left + area.Width \ 2), -1, 1)
+            Assert.Same(f, gFrmTrialMessage.Owner)
+        Finally
+            Sign.Close(f)
+        End Try
+    End Sub
 End Class
