@@ -42,7 +42,7 @@ Public Class LicenceTests
         Using dlg As New FrmProdID
             Dim suppressed = Function(key As Keys)
                                  Dim e As New KeyEventArgs(key)
-                                 GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg.txtProdID, {e})
+                                 Sign.Raise(dlg.txtProdID, "OnKeyDown", e)
                                  Return e.SuppressKeyPress
                              End Function
             For Each key In {Keys.D0, Keys.D1, Keys.I, Keys.L, Keys.O, Keys.Q}

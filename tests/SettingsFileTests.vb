@@ -63,7 +63,7 @@ Public Class SettingsFileTests
                 Sub() f.tsmiSettings.PerformClick(),
                 Sub(dlg)
                     Choose(dlg, mOther)
-                    GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg.lbFileNames, {EventArgs.Empty})
+                    Sign.Raise(dlg.lbFileNames, "OnDoubleClick", EventArgs.Empty)
                 End Sub)
             Assert.Equal(gProgDir & "Settings\" & mOther, gSettingsFileName)
             Assert.Equal(2, gNumPanels)

@@ -45,6 +45,11 @@ Module Sign
         Return f
     End Function
 
+    ''' <summary>Raises a control's event the way Windows Forms does, through its protected On... method.</summary>
+    Sub Raise(ByVal target As Control, ByVal onMethod As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(onMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {e})
+    End Sub
+
     Sub Pump(ByVal milliseconds As Integer)
         Dim until As Date = Now.AddMilliseconds(milliseconds)
         Do

@@ -8,7 +8,7 @@ Public Class WindowTests
     End Function
 
     Private Shared Sub KeyDown(ByVal f As FrmMain, ByVal keys As Keys)
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {New KeyEventArgs(keys)})
+        Sign.Raise(f, "OnKeyDown", New KeyEventArgs(keys))
     End Sub
 
     <Fact>
