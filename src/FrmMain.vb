@@ -403,7 +403,11 @@ Public Class FrmMain
     Private Sub tmrTrialMessage_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If gFrmTrialMessage Is Nothing Then gFrmTrialMessage = New FrmTrialMessage
         gFrmTrialMessage.Bounds = Me.RectangleToScreen(Me.ClientRectangle)
-        If Not gFrmTrialMessage.Visible Then gFrmTrialMessage.Show(Me)
+        If Not gFrmTrialMessage.Visible Then
+            gFrmTrialMessage.Show(Me)
+            ' Under Mono the form just shown takes the keyboard; this gives the keys back to the sign.
+            Me.Focus()
+        End If
         gFrmTrialMessage.Refresh()
     End Sub
     Private Sub tsmiExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiExit.Click

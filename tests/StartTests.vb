@@ -57,6 +57,7 @@ Public Class StartTests
             Assert.True(area.Contains(notice) AndAlso notice.Width < area.Width AndAlso notice.Height < area.Height)
             Assert.InRange(notice.Left + notice.Width \ 2 - (area.Left + area.Width \ 2), -1, 1)
             Assert.Same(f, gFrmTrialMessage.Owner)
+            Assert.True(f.Focused, "the sign keeps the keys for Escape and Alt+Enter")
         Finally
             Sign.Close(f)
         End Try
