@@ -28,7 +28,7 @@ Public Class FrmProdID
 
     Private Sub txtProdID_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtProdID.KeyDown
 
-        Dim Char1 As Char = ChrW(e.KeyValue)
+        Dim Char1 As Char = ChrW(e.KeyCode)
 
         If (Char1 >= "0" And Char1 <= "9") Or (Char1 >= "A" And Char1 <= "Z") Then
 

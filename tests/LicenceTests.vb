@@ -45,10 +45,11 @@ Public Class LicenceTests
                                  Sign.Raise(dlg.txtProdID, "OnKeyDown", e)
                                  Return e.SuppressKeyPress
                              End Function
-            For Each key In {Keys.D0, Keys.D1, Keys.I, Keys.L, Keys.O, Keys.Q}
+            For Each key In {Keys.D0, Keys.D1, Keys.I, Keys.L, Keys.O, Keys.Q, Keys.Shift Or Keys.I}
                 Assert.True(suppressed(key), key.ToString())
             Next
-            For Each key In {Keys.D2, Keys.A, Keys.Z}
+            ' with Shift held, Mono's KeyValue carries the modifier bits too
+            For Each key In {Keys.D2, Keys.A, Keys.Z, Keys.Shift Or Keys.A, Keys.Shift Or Keys.ShiftKey}
                 Assert.False(suppressed(key), key.ToString())
             Next
         End Using
