@@ -199,8 +199,8 @@ Public Class FrmMain
                     End Select
                 End With
 
-                'dispose of panel's child controls
-                For Each ctl In Panel.Controls
+                'dispose of panel's child controls; a copy is walked, since each Dispose takes one out
+                For Each ctl In Panel.Controls.OfType(Of Control)().ToArray()
                     ctl.Dispose()
                 Next ctl
 
@@ -597,8 +597,8 @@ Public Class FrmMain
         End If
     End Sub
     ''' <summary>
-    ''' Returns the first panel in index order whose bounds contain the point, edges included, or 0
-    ''' when none does.
+    ''' Returns the first panel in index order whose bounds contain the point (in the form's client
+    ''' coordinates), edges included, or 0 when none does.
     ''' </summary>
     Private Function GetPanelNum(ByVal targetPoint As Point) As Integer
         Dim X As Double
@@ -624,7 +624,7 @@ Public Class FrmMain
         'that the input file folder and filename context menu items open to the
         'correct location when clicked.
         Dim Index As Integer
-        Index = GetPanelNum(System.Windows.Forms.Cursor.Position)
+        Index = GetPanelNum(Me.PointToClient(System.Windows.Forms.Cursor.Position))
         If Index > 0 Then
             msInputFolderName = PathOnly(MakeFullPath(gProgDir, gPanelSettings(Index).InputFile))
             msInputFileName = FileNameOnly(gPanelSettings(Index).InputFile)

@@ -38,12 +38,14 @@ Public Class HostTests
         Sign.WritePicture("x.png", 4, 4)
         Dim viewer = Function(left As Integer, inputFile As String) "<Panel Type=""ImageViewer""><Position><Left>" & left &
                                  "</Left><Width>33</Width></Position><ImageViewer><InputFile>" & Sign.Dir & inputFile & "</InputFile></ImageViewer></Panel>"
-        Dim f = Sign.Start(viewer(0, "x.png") & viewer(33, "*.png") & viewer(66, "gone.png"))
+        ' the window stands away from the screen's corner, so screen and window points differ
+        Dim f = Sign.Start(viewer(0, "x.png") & viewer(33, "*.png") & viewer(66, "gone.png"), window:=
+                           "<Position><Left units=""pixels"">300</Left><Top units=""pixels"">50</Top><Width units=""pixels"">600</Width><Height units=""pixels"">400</Height></Position>")
         Try
             Dim folder = gProgDir & Sign.Dir
             Dim viewFolderOf = Function(panelNum As Integer)
                                    Dim r = gPanels(panelNum).Bounds
-                                   Cursor.Position = New Point(r.Left + r.Width \ 2, r.Top + r.Height \ 2)
+                                   Cursor.Position = f.PointToScreen(New Point(r.Left + r.Width \ 2, r.Top + r.Height \ 2))
                                    Return Shelled("EXPLORER", Sub()
                                                                   f.cmsMain.Show(f, Point.Empty)
                                                                   f.tsmiInputFolder.PerformClick()

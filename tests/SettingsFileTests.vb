@@ -129,10 +129,14 @@ Public Class SettingsFileTests
     <Fact>
     Sub ReloadSettingsFileRereadsAnEditedFile()
         Sign.NewFolder()
-        Dim f = Sign.Start("<Panel Type=""KSDataPort""></Panel>")
+        Dim label = "<Element Type=""Label"" FieldSection=""System"" FieldName=""Time""/>"
+        Dim f = Sign.Start("<Panel Type=""KSDataPort""><KSDataPort><DisplayElements>" & label & label & label & "</DisplayElements></KSDataPort></Panel>")
         Try
+            Dim oldLabels = gPanels(1).Controls.OfType(Of Control)().ToArray()
+            Assert.Equal(3, oldLabels.Length)
             Sign.WriteFile("s.xml", Sign.Settings("<Panel Type=""HTML""/><Panel Type=""KSDataPort""/><Panel Type=""HTML""/>"))
             f.tsmiReloadSettingsFile.PerformClick()
+            Assert.All(oldLabels, Sub(c) Assert.True(c.IsDisposed))
             Assert.Equal(3, gNumPanels)
             Assert.Equal("HTML", gPanelSettings(3).Type)
         Finally
