@@ -1105,6 +1105,7 @@ Module DigitalSignController
     Dim FileName As String
     Dim minInterval As Double = 0
     Dim iCachedFile As Integer
+    Dim changedFiles As New List(Of Integer) ' cached files read with a change in this tick
     u = Now
 
     For j = 1 To gNumPanels
@@ -1239,6 +1240,8 @@ Module DigitalSignController
                       Exit For
                     End If
                   Next
+                  ' Another panel on the same file may have read the change earlier in this tick.
+                  doRestrictionFormula = changedFiles.Contains(iCachedFile)
 
                   If iCachedFile = 0 Then
                     gNumCachedFiles = gNumCachedFiles + 1
@@ -1262,10 +1265,11 @@ Module DigitalSignController
                             gCachedFiles(iCachedFile).FileText = My.Computer.FileSystem.ReadAllText(gCachedFiles(iCachedFile).FileName)
                             If gCachedFiles(iCachedFile).LastTimeStamp <> ksDate0 Then
                               doRestrictionFormula = True
+                              changedFiles.Add(iCachedFile)
                             Else
                               bFoundNotSeen = True
                             End If
-                            If (u - gCachedFiles(iCachedFile).LastTimeChecked).Seconds > 1 Then
+                            If (u - gCachedFiles(iCachedFile).LastTimeChecked).TotalSeconds > 1 Then
                               gCachedFiles(iCachedFile).LastTimeStamp = dFileTimeStamp
                             End If
                           Catch Ex As Exception
@@ -1323,14 +1327,14 @@ Module DigitalSignController
           End If
 
           'Get the panel with the shortest update interval so we can set the minimum timer interval
-          If .UpdateInterval < minInterval Then
+          If minInterval = 0 OrElse .UpdateInterval < minInterval Then
             minInterval = .UpdateInterval
           End If
         End If
       End With
     Next
     If minInterval > 0 Then
-      gFrmMain.tmrFileChanges.Interval = CInt(minInterval * 1000 / 2) - 3
+      gFrmMain.tmrFileChanges.Interval = Math.Max(1, CInt(minInterval * 1000 / 2) - 3)
     End If
 
   End Sub
@@ -1585,9 +1589,9 @@ Module DigitalSignController
         chOp = ""
         chTest = sNumberQ2.Substring(0, 1)
 
-        ' Codes 1 to ksNumOps are operators. The higher control characters (27, 31) are type
-        ' markers and are handled below.
-        If chTest <= Chr(ksNumOps) Then
+        ' Codes 1 to ksNumOps are operators. The other control characters (0 for an empty group,
+        ' 27, 31) are type markers and are handled below.
+        If chTest >= Chr(1) AndAlso chTest <= Chr(ksNumOps) Then
           'we found an operator so get the operator string out of the operator table
           sOp = ksOperators.Substring(2 * (Asc(chTest) - 1), 2).TrimEnd()
         ElseIf sNumberQ2.Length > 0 Then
@@ -2502,7 +2506,7 @@ Module DigitalSignController
       ' that would run past the area is cut to end at its edge.
       If (Flags And 1) <> 0 Then
         If (ctlControl.Left - OffSetX) + iResult - 1 > ClientWidth Then
-          iResult = ClientWidth - ctlControl.Left + 1
+          iResult = ClientWidth - (ctlControl.Left - OffSetX) + 1
         End If
       Else
         If (ctlControl.Left) + iResult - 1 > ClientWidth Then
@@ -2561,7 +2565,7 @@ Module DigitalSignController
     If iLimit = True Then
       If (Flags And 1) <> 0 Then
         If (ctlControl.Top - OffsetY) + iResult - 1 > ClientHeight Then
-          iResult = ClientHeight - ctlControl.Top + 1
+          iResult = ClientHeight - (ctlControl.Top - OffsetY) + 1
         End If
       Else
         If (ctlControl.Top) + iResult - 1 > ClientHeight Then

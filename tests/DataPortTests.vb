@@ -18,17 +18,14 @@ Public Class DataPortTests
             "<Position><Left>0</Left><Width>100</Width><Top>0</Top><Height>5</Height></Position></Element>"
     End Function
 
-    Private Shared Function Panel(ByVal elements As String, Optional ByVal variables As String = "", Optional ByVal restriction As String = "") As String
-        Return "<Panel Type=""KSDataPort"">" & restriction & "<KSDataPort><InputFile>" & Sign.FullDir & "/data.txt</InputFile><Variables>" & variables &
+    Private Shared Function Panel(ByVal elements As String, Optional ByVal variables As String = "", Optional ByVal restriction As String = "",
+                                  Optional ByVal file As String = "data.txt") As String
+        Return "<Panel Type=""KSDataPort"">" & restriction & "<KSDataPort><InputFile>" & Sign.FullDir & "/" & file & "</InputFile><Variables>" & variables &
             "</Variables><DisplayElements>" & elements & "</DisplayElements></KSDataPort></Panel>"
     End Function
 
     ''' <summary>Starts the sign on the data file (after Sign.NewFolder); the first reading only primes the cache.</summary>
     Private Shared Function StartOnData(ByVal panels As String) As FrmMain
-        ' The cache's time stamp is not kept in seconds 0 and 1 of a minute; keep clear of them.
-        Do While Now.Second < 2 OrElse Now.Second > 50
-            Threading.Thread.Sleep(200)
-        Loop
         WriteData(Data)
         Dim f = Sign.Start(panels)
         Sign.Pump(600)
@@ -36,10 +33,10 @@ Public Class DataPortTests
     End Function
 
     ''' <summary>The control of the panel's display element with this field name.</summary>
-    Private Shared Function Ctl(ByVal field As String, Optional ByVal section As String = Nothing) As Control
-        With gKSDataPortSettings(gPanelSettings(1).SettingsPtr)
+    Private Shared Function Ctl(ByVal field As String, Optional ByVal section As String = Nothing, Optional ByVal panelNum As Integer = 1) As Control
+        With gKSDataPortSettings(gPanelSettings(panelNum).SettingsPtr)
             For i = 1 To .NumDisplayElements
-                If .DisplayElements(i).FieldName = field AndAlso (section Is Nothing OrElse .DisplayElements(i).FieldSection = section) Then Return gPanels(1).Controls(i - 1)
+                If .DisplayElements(i).FieldName = field AndAlso (section Is Nothing OrElse .DisplayElements(i).FieldSection = section) Then Return gPanels(panelNum).Controls(i - 1)
             Next
         End With
         Return Nothing
@@ -48,17 +45,19 @@ Public Class DataPortTests
     <Fact>
     Sub DataPanelShowsTheFileAndEachLaterWrite()
         Sign.NewFolder()
-        Dim f = StartOnData(Panel(Element("Label", "Header", "Customer", "Customer: ") & Element("Label", "Header", "Total") &
+        ' the first panel's file is missing, which counts as a change on every tick, for that panel alone
+        Dim f = StartOnData(Panel("", , , "gone.txt") & Panel(Element("Label", "Header", "Customer", "Customer: ") & Element("Label", "Header", "Total") &
                                   Element("Label", "System", "Date", "yyyy-MM-dd")))
         Try
-            Assert.Equal(Now.ToString("yyyy-MM-dd"), Ctl("Date").Text)
-            Assert.Equal("Customer: ", Ctl("Customer").Text) ' primed, not shown yet
+            Assert.Equal(Now.ToString("yyyy-MM-dd"), Ctl("Date", , 2).Text)
+            Assert.Equal("Customer: ", Ctl("Customer", , 2).Text) ' primed, not shown yet
+            Assert.True(Sign.WaitFor(Function() gPanelSettings(2).UpdateInterval = 1, 5000)) ' polling backs off
             WriteData(Data)
-            Assert.True(Sign.WaitFor(Function() Ctl("Customer").Text = "Customer: Bob Smith", 3000))
+            Assert.True(Sign.WaitFor(Function() Ctl("Customer", , 2).Text = "Customer: Bob Smith", 3000))
             WriteData(Data.Replace("Bob Smith", "Al"))
-            Assert.True(Sign.WaitFor(Function() Ctl("Customer").Text = "Customer: Al", 3000))
+            Assert.True(Sign.WaitFor(Function() Ctl("Customer", , 2).Text = "Customer: Al", 3000))
             File.Delete(Path.Combine(Sign.FullDir, "data.txt"))
-            Assert.True(Sign.WaitFor(Function() Ctl("Customer").Text = "Customer: " AndAlso Ctl("Total").Text = "", 3000))
+            Assert.True(Sign.WaitFor(Function() Ctl("Customer", , 2).Text = "Customer: " AndAlso Ctl("Total", , 2).Text = "", 3000))
         Finally
             Sign.Close(f)
         End Try
@@ -78,13 +77,13 @@ Public Class DataPortTests
             {"TxtEq", "[Header,Customer]=""Bob Smith"""}, {"TxtLt", "[Header,Customer]<""Carl"""}, {"TxtGt", "[Header,Customer]>""Carl"""},
             {"TxtGe", "[Header,Customer]>=""bob"""}, {"TxtLe", "[Header,Customer]<=""Bob"""},
             {"And", "([Header,Total]>10)&&([Header,NumLines]=2)"}, {"Or", "([Header,Total]>10)||([Header,NumLines]=2)"},
-            {"Quoted", """10""+[Header,Total]"}, {"Code", """A""+{33}"},
+            {"Quoted", """10""+[Header,Total]"}, {"Code", """A""+{33}"}, {"EmptyGroup", """A""+("""")"},
             {"Right", "[Header,Customer,3,R]"}, {"Left", "[Header,Customer,3]"}, {"Current", "[CurrentLineItem,Description]"}}
         Dim expected = New Dictionary(Of String, String) From {
             {"Add", "15.00"}, {"LeftToRight", "20.00"}, {"ByZero", "0"}, {"Divide", "3.125"}, {"Join", "Bob Smith is here"},
             {"NumGt", "1"}, {"NumLt", "0"}, {"NumLe", "1"}, {"NumGe", "0"}, {"NumEq", "1"},
             {"TxtEq", "1"}, {"TxtLt", "1"}, {"TxtGt", "0"}, {"TxtGe", "1"}, {"TxtLe", "0"},
-            {"And", "0"}, {"Or", "1"}, {"Quoted", "1012.50"}, {"Code", "A!"},
+            {"And", "0"}, {"Or", "1"}, {"Quoted", "1012.50"}, {"Code", "A!"}, {"EmptyGroup", "A"},
             {"Right", "ith"}, {"Left", "Bob"}, {"Current", "Scone"}}
         Dim variables = "", elements = ""
         For Each v In formulas

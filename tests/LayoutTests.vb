@@ -76,6 +76,7 @@ Public Class LayoutTests
             Dim started = gPanelSettings(1).LastUpdate
             Assert.True(Sign.WaitFor(Function() gPanelSettings(1).LastUpdate > started, 3000))
             Assert.True(f.tmrFileChanges.Enabled)
+            Assert.Equal(97, f.tmrFileChanges.Interval) ' half the fastest panel's 0.2 s, less 3 ms
         Finally
             Sign.Close(f)
         End Try
