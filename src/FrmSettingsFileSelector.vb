@@ -197,10 +197,10 @@ Public Class FrmSettingsFileSelector
 
         If KSFileExists(jpgFile) Then
             Try
-                ' If the file is not a picture, the image already shown stays in place.
                 pbScreenShot.Image = Image.FromStream(New MemoryStream(File.ReadAllBytes(jpgFile)))
             Catch
-                ' If file is not of a picture file type do nothing
+                ' If file is not of a picture file type show none
+                pbScreenShot.Image = Nothing
             End Try
         Else
             pbScreenShot.Image = Nothing

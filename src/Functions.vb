@@ -55,13 +55,12 @@ Module Functions
 
         Else
 
-            ' CInt rounds to the nearest whole number, so 359 degrees gives 6, which is
-            ' handled with 0. Hues outside -30 to 390 match no case and leave R, G and B as
-            ' passed in.
-            iSextant = CInt(h / 60)        ' 0 to 5 range
-            ' f is the distance from the nearest multiple of 60, from 0 to 0.5. For example,
-            ' 75 degrees gives sextant 1 and f 0.25.
-            Dim f As Single = (Math.Abs((h / 60) - iSextant))
+            ' Int rounds down, so 360 degrees gives 6, which is handled with 0. Hues outside
+            ' 0 to 420 match no case and leave R, G and B as passed in.
+            iSextant = Int(h / 60)        ' 0 to 5 range
+            ' f is the distance from the sextant's start, from 0 to 1. For example, 75
+            ' degrees gives sextant 1 and f 0.25.
+            Dim f As Single = (h / 60) - iSextant
 
             fMin = l * (1.0F - s)
             fMid = l * (1.0F - (f * s))

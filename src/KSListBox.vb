@@ -173,16 +173,17 @@ Public Class KSListBox
                 End If
             End If
             If factor <= 0 Then factor = 1.33
-            mRowHeight = CInt(Me.FontHeight * factor)
+            mRowHeight = Math.Max(1, CInt(Me.FontHeight * factor))
             mNumRows = Me.ClientSize.Height \ mRowHeight
         End If
 
         If mNumRows <> mNumLblLines Then
             If mNumRows < mNumLblLines Then
-                ' Surplus labels leave Controls before ReDim Preserve drops the last references to
-                ' them.
+                ' Surplus labels leave Controls and are disposed before ReDim Preserve drops the last
+                ' references to them.
                 For lbl As Integer = mNumLblLines To mNumRows + 1 Step -1
                     Me.Controls.Remove(mlblLines(lbl))
+                    mlblLines(lbl).Dispose()
                 Next
             End If
             ReDim Preserve mlblLines(mNumRows)
