@@ -12,7 +12,7 @@ Public Class FrmMain
     ''' Last state shown in the Size menu. It holds a FormWindowState value, or a FormWindowStateEx
     ''' value when the form has no border.
     ''' </summary>
-    Private msWindowState As Integer
+    Private miWindowState As Integer
     Private msInputFileName As String
     Private msInputFolderName As String
 
@@ -22,8 +22,8 @@ Public Class FrmMain
     ''' value.
     ''' </summary>
     Public Enum FormWindowStateEx
-        FullScreen = &HFFFFFFFE
-        NoBorders = &HFFFFFF9D
+        FullScreen = -2
+        NoBorders = -99
     End Enum
 
     Public Sub New()
@@ -41,7 +41,7 @@ Public Class FrmMain
 
         ' -99999 matches no state, so the first UpdateWindowState call always refreshes the menu
         ' checks.
-        msWindowState = -99999  'may be unnecessary since initial windowstate is set via settings file and/or command-line arguments
+        miWindowState = -99999  'may be unnecessary since initial windowstate is set via settings file and/or command-line arguments
 
         InitGlobalVars()
         CheckLicense()
@@ -51,19 +51,18 @@ Public Class FrmMain
         ' Escape ends the process at once through End, so no FormClosing or Dispose code runs.
         If e.KeyData = Keys.Escape Then
             End
-        ElseIf e.KeyData = (Keys.LButton Or Keys.MButton Or Keys.Back Or Keys.Alt) Then
-            ' 1 Or 4 Or 8 is 13, the Enter key, so this branch is Alt+Enter. It switches between
-            ' FullScreen and Normal.
+        ElseIf e.KeyData = (Keys.Enter Or Keys.Alt) Then
+            ' Alt+Enter switches between FullScreen and Normal.
             If Me.WindowState = FormWindowState.Maximized Then
                 SetWindowState("Normal")
             Else
                 SetWindowState("FullScreen")
             End If
-        ElseIf e.KeyData = (Keys.LButton Or Keys.MButton Or Keys.Back Or Keys.Control Or Keys.Alt) Then
-            ' This branch is Ctrl+Alt+Enter, which toggles the border while keeping the size. A
-            ' non-negative msWindowState means the window has a border, because FullScreen and
-            ' NoBorders are negative.
-            If msWindowState >= 0 Then
+        ElseIf e.KeyData = (Keys.Enter Or Keys.Control Or Keys.Alt) Then
+            ' Ctrl+Alt+Enter toggles the border while keeping the size. A non-negative
+            ' miWindowState means the window has a border, because FullScreen and NoBorders are
+            ' negative.
+            If miWindowState >= 0 Then
                 If Me.WindowState = FormWindowState.Maximized Then
                     SetWindowState("FullScreen")
                 Else
@@ -126,8 +125,8 @@ Public Class FrmMain
         ' The painted border is drawn only when the panel has no native border and the settings
         ' ask for one. This is the same test PaintPanel uses, so only then is its width kept clear
         ' on each side. Example: a 400 px panel with a 3 px border leaves 394 px.
-        If (gPanels(PanelNum).BorderStyle = BorderStyle.None And gPanelSettings(PanelNum).BorderStyle = 1) Then
-            Border = CInt(gPanelSettings(PanelNum).BorderWidth)
+        If (gPanels(PanelNum).BorderStyle = BorderStyle.None And gPanelSettings(PanelNum).BorderStyle = enBorderStyle.ThinLine) Then
+            Border = gPanelSettings(PanelNum).BorderWidth
         Else
             Border = 0
         End If
@@ -282,7 +281,7 @@ Public Class FrmMain
                         'load current image file in image control
                         MediaFilename = GetNextFileName(Index)
                         If MediaFilename.Length > 0 Then
-                            MediaPicture.BackgroundImage = CType(LoadPicture(MediaFilename), Image)
+                            MediaPicture.BackgroundImage = LoadPicture(MediaFilename)
                         End If
                         'set position and size of image control
                         SetImageViewerSize(Index)
@@ -460,27 +459,27 @@ Public Class FrmMain
     ''' stays 1 whatever the border.
     ''' </summary>
     Public Sub UpdateWindowState()
-        Dim WindowStateMessage As Integer = CInt(Me.WindowState)
+        Dim CurrentWindowState As Integer = CInt(Me.WindowState)
 
-        If WindowStateMessage <> FormWindowState.Minimized Then
+        If CurrentWindowState <> FormWindowState.Minimized Then
             If Me.FormBorderStyle = FormBorderStyle.None Then
-                If WindowStateMessage <> FormWindowState.Normal Then
-                    WindowStateMessage = -WindowStateMessage
+                If CurrentWindowState <> FormWindowState.Normal Then
+                    CurrentWindowState = -CurrentWindowState
                 Else
-                    WindowStateMessage = CInt(FormWindowStateEx.NoBorders)
+                    CurrentWindowState = CInt(FormWindowStateEx.NoBorders)
                 End If
             End If
         End If
 
         ' Menu checks are rewritten only when the value changes.
-        If msWindowState <> WindowStateMessage Then
-            msWindowState = WindowStateMessage
+        If miWindowState <> CurrentWindowState Then
+            miWindowState = CurrentWindowState
 
-            tsmiSizeFullScreen.Checked = WindowStateMessage = FormWindowStateEx.FullScreen
-            tsmiSizeMaximized.Checked = WindowStateMessage = FormWindowState.Maximized
-            tsmiSizeNormal.Checked = WindowStateMessage = FormWindowState.Normal
-            tsmiSizeNoBorders.Checked = WindowStateMessage = FormWindowStateEx.NoBorders
-            tsmiSizeMinimized.Checked = WindowStateMessage = FormWindowState.Minimized
+            tsmiSizeFullScreen.Checked = CurrentWindowState = FormWindowStateEx.FullScreen
+            tsmiSizeMaximized.Checked = CurrentWindowState = FormWindowState.Maximized
+            tsmiSizeNormal.Checked = CurrentWindowState = FormWindowState.Normal
+            tsmiSizeNoBorders.Checked = CurrentWindowState = FormWindowStateEx.NoBorders
+            tsmiSizeMinimized.Checked = CurrentWindowState = FormWindowState.Minimized
         End If
     End Sub
     Private Sub MediaPlayer_PlayStateChange(ByVal sender As Object, ByVal e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent)
@@ -715,12 +714,12 @@ Public Class FrmMain
 
         ' Same border test as ResizeKSDataPortElements, so the painted border falls in the space
         ' reserved there.
-        If gPanelSettings(PanelNum).BorderStyle = 1 AndAlso tPanel.BorderStyle = BorderStyle.None Then
+        If gPanelSettings(PanelNum).BorderStyle = enBorderStyle.ThinLine AndAlso tPanel.BorderStyle = BorderStyle.None Then
             Functions.PaintBorder(tPanel, gPanelSettings(PanelNum).BorderColor, gPanelSettings(PanelNum).BorderWidth)
         End If
     End Sub
 
-    Private Sub EditFileToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiEditFile.Click
+    Private Sub tsmiEditFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiEditFile.Click
         Dim FileName As String
         FileName = gSettingsFileName
         EditSettingsFile(FileName)
