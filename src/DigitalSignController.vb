@@ -1058,11 +1058,11 @@ Module DigitalSignController
                           CurControl = PictureBoxControl
 
                         Case Else
-                          Dim CurControl2 As New Label
-                          CurControl2.Text = "type - " & .Type & " - not supported"
-                          CurControl2.AutoSize = True
-                          curPanel.Controls.Add(CurControl2)
-                          CurControl = CurControl2
+                          Dim lblUnsupported As New Label
+                          lblUnsupported.Text = "type - " & .Type & " - not supported"
+                          lblUnsupported.AutoSize = True
+                          curPanel.Controls.Add(lblUnsupported)
+                          CurControl = lblUnsupported
 
                       End Select
 
@@ -1545,7 +1545,7 @@ Module DigitalSignController
   End Sub
 
   ''' <summary>
-  ''' Evaluates the token string built by ParseKSDatatportFormula. Tokens are separated by Chr(30).
+  ''' Evaluates the token string built by ParseKSDataportFormula. Tokens are separated by Chr(30).
   ''' A token starting with Chr(1) to Chr(ksNumOps) is an operator code, Chr(27) in front marks a
   ''' text operand, and anything else is a number. Operands are combined strictly left to right as
   ''' they arrive, with no operator precedence.
@@ -1554,8 +1554,8 @@ Module DigitalSignController
     Dim chTest As String
     Dim chOp As String
     Dim sOp As String
-    Dim sNumberQ1 As String
-    Dim sNumberQ2 As String
+    Dim sLeftMarker As String
+    Dim sOperand As String
     Dim s1 As String
     Dim lPos2 As Integer
 
@@ -1564,7 +1564,7 @@ Module DigitalSignController
     strValue = sFormula
 
     sOp = ""
-    sNumberQ1 = ""
+    sLeftMarker = ""
     s1 = ""
 
     Do While strValue.Length > 1
@@ -1576,31 +1576,31 @@ Module DigitalSignController
       ' of the string.
       lPos2 = strValue.IndexOf(Chr(30), 1)
       If lPos2 > 1 Then
-        sNumberQ2 = strValue.Substring(1, lPos2 - 1)
+        sOperand = strValue.Substring(1, lPos2 - 1)
         strValue = strValue.Substring(lPos2)
       Else
-        sNumberQ2 = strValue.Substring(1)
+        sOperand = strValue.Substring(1)
         strValue = ""
       End If
 
       ' Text before the first Chr(30) and empty tokens are skipped. This is why the parser turns
       ' an empty field into a single space.
-      If (chTest = Chr(30)) And (sNumberQ2.Length > 0) Then
+      If (chTest = Chr(30)) And (sOperand.Length > 0) Then
         chOp = ""
-        chTest = sNumberQ2.Substring(0, 1)
+        chTest = sOperand.Substring(0, 1)
 
         ' Codes 1 to ksNumOps are operators. The other control characters (0 for an empty group,
         ' 27, 31) are type markers and are handled below.
         If chTest >= Chr(1) AndAlso chTest <= Chr(ksNumOps) Then
           'we found an operator so get the operator string out of the operator table
           sOp = ksOperators.Substring(2 * (Asc(chTest) - 1), 2).TrimEnd()
-        ElseIf sNumberQ2.Length > 0 Then
+        ElseIf sOperand.Length > 0 Then
 
           'a control character in front of the operand marks its type.
-          'If it is there remove it from the beginning of sNumberQ2.
+          'If it is there remove it from the beginning of sOperand.
           If chTest < " " Then
             chOp = chTest
-            sNumberQ2 = sNumberQ2.Substring(1)
+            sOperand = sOperand.Substring(1)
           End If
 
           If s1.Length > 0 Then
@@ -1609,7 +1609,7 @@ Module DigitalSignController
 
               ' An unmarked operand that does not start like a number, for example a field holding
               ' a name, is handled as text.
-              If sNumberQ2.Length > 0 AndAlso InStr("-.0123456789", sNumberQ2.Substring(0, 1)) = 0 Then
+              If sOperand.Length > 0 AndAlso InStr("-.0123456789", sOperand.Substring(0, 1)) = 0 Then
 
                 'the first character isn't a part of a number: interpret this as a string
                 chOp = Chr(27)
@@ -1623,17 +1623,17 @@ Module DigitalSignController
             If s1.Substring(0, 1) < " " Then s1 = s1.Substring(1)
 
             'if either operand is marked as text, treat the operator as a string operator.
-            If (chOp = Chr(27)) Or (sNumberQ1 = Chr(27)) Then
+            If (chOp = Chr(27)) Or (sLeftMarker = Chr(27)) Then
 
-              ' sNumberQ1 remembers whether the left operand was text, so one text side makes the
+              ' sLeftMarker remembers whether the left operand was text, so one text side makes the
               ' whole operation textual.
               Select Case sOp
                 ' With no operator between two text operands, they are joined the same way as with
                 ' "+".
                 Case "+", ""
                   'text/string concatenation
-                  s1 = s1 & sNumberQ2
-                  sNumberQ1 = Chr(27)
+                  s1 = s1 & sOperand
+                  sLeftMarker = Chr(27)
                   s1 = Chr(27) & s1
 
                 Case Else
@@ -1642,7 +1642,7 @@ Module DigitalSignController
                     ' upper-cased copies.
                     Case "="
                       'string equals
-                      If s1 = sNumberQ2 Then
+                      If s1 = sOperand Then
                         s1 = "1"
                       Else
                         s1 = "0"
@@ -1650,7 +1650,7 @@ Module DigitalSignController
 
                     Case ">"
                       'string Greater Than
-                      If (s1.ToUpper > sNumberQ2.ToUpper) Then
+                      If (s1.ToUpper > sOperand.ToUpper) Then
                         s1 = "1"
                       Else
                         s1 = "0"
@@ -1658,7 +1658,7 @@ Module DigitalSignController
 
                     Case "<"
                       'string Less Than
-                      If (s1.ToUpper < sNumberQ2.ToUpper) Then
+                      If (s1.ToUpper < sOperand.ToUpper) Then
                         s1 = "1"
                       Else
                         s1 = "0"
@@ -1666,7 +1666,7 @@ Module DigitalSignController
 
                     Case ">="
                       'string Greater Than Or Equal To
-                      If (s1.ToUpper >= sNumberQ2.ToUpper) Then
+                      If (s1.ToUpper >= sOperand.ToUpper) Then
                         s1 = "1"
                       Else
                         s1 = "0"
@@ -1674,7 +1674,7 @@ Module DigitalSignController
 
                     Case "<="
                       'string Less Than Or Equal To
-                      If (s1.ToUpper <= sNumberQ2.ToUpper) Then
+                      If (s1.ToUpper <= sOperand.ToUpper) Then
                         s1 = "1"
                       Else
                         s1 = "0"
@@ -1690,47 +1690,47 @@ Module DigitalSignController
               'go through the numerical operators
               Select Case sOp
                 Case "+"
-                  s1 = KPCDec(s1) + KPCDec(sNumberQ2)
+                  s1 = KPCDec(s1) + KPCDec(sOperand)
 
                 Case "-"
-                  s1 = KPCDec(s1) - KPCDec(sNumberQ2)
+                  s1 = KPCDec(s1) - KPCDec(sOperand)
 
                 Case "*"
-                  s1 = KPCDec(s1) * KPCDec(sNumberQ2)
+                  s1 = KPCDec(s1) * KPCDec(sOperand)
 
                 Case "/"
-                  s1 = Divide(KPCDec(s1), KPCDec(sNumberQ2))
+                  s1 = Divide(KPCDec(s1), KPCDec(sOperand))
 
                 Case "="
-                  If KPCDec(s1) = KPCDec(sNumberQ2) Then
+                  If KPCDec(s1) = KPCDec(sOperand) Then
                     s1 = "1"
                   Else
                     s1 = "0"
                   End If
 
                 Case ">"
-                  If KPCDec(s1) > KPCDec(sNumberQ2) Then
+                  If KPCDec(s1) > KPCDec(sOperand) Then
                     s1 = "1"
                   Else
                     s1 = "0"
                   End If
 
                 Case "<"
-                  If KPCDec(s1) < KPCDec(sNumberQ2) Then
+                  If KPCDec(s1) < KPCDec(sOperand) Then
                     s1 = "1"
                   Else
                     s1 = "0"
                   End If
 
                 Case ">="
-                  If KPCDec(s1) >= KPCDec(sNumberQ2) Then
+                  If KPCDec(s1) >= KPCDec(sOperand) Then
                     s1 = "1"
                   Else
                     s1 = "0"
                   End If
 
                 Case "<="
-                  If KPCDec(s1) <= KPCDec(sNumberQ2) Then
+                  If KPCDec(s1) <= KPCDec(sOperand) Then
                     s1 = "1"
                   Else
                     s1 = "0"
@@ -1740,7 +1740,7 @@ Module DigitalSignController
                 ' comparisons, this acts as a logical and/or.
                 Case "&&"
                   'and
-                  If (KPCLng(s1) And KPCLng(sNumberQ2)) <> 0 Then
+                  If (KPCLng(s1) And KPCLng(sOperand)) <> 0 Then
                     s1 = "1"
                   Else
                     s1 = "0"
@@ -1748,7 +1748,7 @@ Module DigitalSignController
 
                 Case "||"
                   'or
-                  If (KPCLng(s1) Or KPCLng(sNumberQ2)) <> 0 Then
+                  If (KPCLng(s1) Or KPCLng(sOperand)) <> 0 Then
                     s1 = "1"
                   Else
                     s1 = "0"
@@ -1761,9 +1761,9 @@ Module DigitalSignController
           Else
 
             ' First operand: it is stored as it is, and its type marker (empty or Chr(27)) is kept
-            ' in sNumberQ1.
-            s1 = sNumberQ2
-            sNumberQ1 = chOp
+            ' in sLeftMarker.
+            s1 = sOperand
+            sLeftMarker = chOp
 
           End If 's1.length > 0
 
@@ -1813,7 +1813,7 @@ Module DigitalSignController
   Public Function CalcKSDataportFormula(ByRef FileText As String, ByRef HeaderSectionText As String, _
           ByRef LineItemSectionText As String, ByVal sFormula As String) As String
     Dim sTemp As String
-    sTemp = ParseKSDatatportFormula(FileText, HeaderSectionText, LineItemSectionText, sFormula)
+    sTemp = ParseKSDataportFormula(FileText, HeaderSectionText, LineItemSectionText, sFormula)
     Return CalcFormula(sTemp)
   End Function
 
@@ -1823,11 +1823,11 @@ Module DigitalSignController
   ''' first and inserted as one operand. Example: [Header,Total]&gt;100 with Total=12.50 gives
   ''' Chr(30) "12.50" Chr(30) Chr(17) Chr(30) "100".
   ''' </summary>
-  Public Function ParseKSDatatportFormula(ByRef FileText As String, ByRef HeaderSectionText As String, _
+  Public Function ParseKSDataportFormula(ByRef FileText As String, ByRef HeaderSectionText As String, _
                                           ByVal LineItemSectionText As String, ByVal sFormula As String) As String
     Dim chTest As String
     Const strQuote As String = """"
-    Dim sFieldName As String
+    Dim sSectionName As String
     Dim sDimsStr As String
     Dim sDimsStr1 As String
     Dim sDimsStr2 As String
@@ -1838,7 +1838,7 @@ Module DigitalSignController
     Dim lPos1 As Integer
 
     Dim iLastOp As Integer
-    Dim iDepth As Integer
+    Dim iOp As Integer
 
     Dim strValue As String
     strValue = ""
@@ -1850,7 +1850,7 @@ Module DigitalSignController
 
       If chTest = "[" Then
         'it is a field name
-        sFieldName = ""
+        sSectionName = ""
         sDimsStr = ""
         sDimsStr1 = ""
         sDimsStr2 = ""
@@ -1861,7 +1861,7 @@ Module DigitalSignController
         sDimsStr = sTemp.Substring(1, sTemp.IndexOf("]") - 1)
         lDim = sDimsStr.IndexOf(",")
         If lDim > 0 Then
-          sFieldName = Trim(sDimsStr.Substring(0, lDim))
+          sSectionName = Trim(sDimsStr.Substring(0, lDim))
           sDimsStr1 = Trim(sDimsStr.Substring(lDim + 1))
           lDim = sDimsStr1.IndexOf(",")
           If lDim > 0 Then
@@ -1877,11 +1877,11 @@ Module DigitalSignController
 
         ' Header and LineItem are read from the section texts passed in, LineItem only when the
         ' caller supplied one. Any other section name is looked up in the whole data text.
-        If sFieldName = "Header" Then
+        If sSectionName = "Header" Then
           sSectionText = GetIniText(HeaderSectionText, sDimsStr1)
-        ElseIf sFieldName = "LineItem" And LineItemSectionText.Length > 0 Then
+        ElseIf sSectionName = "LineItem" And LineItemSectionText.Length > 0 Then
           sSectionText = GetIniText(LineItemSectionText, sDimsStr1)
-        ElseIf sFieldName = "CurrentLineItem" Then
+        ElseIf sSectionName = "CurrentLineItem" Then
           'sDimsStr1 is the field name
           'get the number of line items
           sSectionText = GetIniText(FileText, "NumLines")
@@ -1980,38 +1980,38 @@ Module DigitalSignController
         End If
       ElseIf (chTest > " ") Then
         'look the character up in the operator table, first as a two character operator
-        iDepth = 0
+        iOp = 0
         ' Two-character operators (>=, <=, <>, &&, ||) are tried first so that ">=" is not read as
         ' ">" followed by "=".
         If sTemp.Length >= 2 Then
           sSectionText = sTemp.Substring(0, 2)
-          iDepth = ksOperators.IndexOf(sSectionText)
-          If iDepth < 0 Then
-            iDepth = 0
+          iOp = ksOperators.IndexOf(sSectionText)
+          If iOp < 0 Then
+            iOp = 0
           Else
             ' Index to code: ">=" is found at index 36, giving 1 + 36 \ 2 = 19.
-            iDepth = 1 + (iDepth \ 2)
+            iOp = 1 + (iOp \ 2)
           End If
         End If
 
-        If iDepth > 0 Then
+        If iOp > 0 Then
           sTemp = sTemp.Substring(2)
         Else
           sSectionText = chTest & " "
-          iDepth = ksOperators.IndexOf(sSectionText)
-          If iDepth < 0 Then
-            iDepth = 0
+          iOp = ksOperators.IndexOf(sSectionText)
+          If iOp < 0 Then
+            iOp = 0
           Else
-            iDepth = 1 + (iDepth \ 2)
+            iOp = 1 + (iOp \ 2)
           End If
-          If iDepth > 0 Then
+          If iOp > 0 Then
             sTemp = sTemp.Substring(1)
           End If
         End If
 
-        If iDepth > 0 Then
-          strValue = strValue & Chr(30) & Chr(iDepth)
-          iLastOp = iDepth
+        If iOp > 0 Then
+          strValue = strValue & Chr(30) & Chr(iOp)
+          iLastOp = iOp
         Else
           ' A plain character starts a new Chr(30) token only right after an operator. Later
           ' characters extend the same operand, so 100 stays one token. At the very start of a
@@ -2041,7 +2041,7 @@ Module DigitalSignController
   ''' elements. FileText is the whole file as read by UpdatePanels.
   ''' </summary>
   Public Sub UpdateKSDataportDisplay(ByVal PanelNum As Integer, ByRef FileText As String)
-    Dim iCustomPanel As Integer
+    Dim iSettingsPtr As Integer
     Dim text As String
     Dim fName As String
     Dim objDisplayElement As udtDisplayElementSettings
@@ -2056,12 +2056,12 @@ Module DigitalSignController
     Dim objKSDataPortSettings As udtKSDataPortSettings
     Dim doMask As Boolean
 
-    iCustomPanel = gPanelSettings(PanelNum).SettingsPtr
+    iSettingsPtr = gPanelSettings(PanelNum).SettingsPtr
     ' SettingsPtr must point into gKSDataPortSettings. Panels without a valid pointer are left
     ' untouched.
-    If (iCustomPanel < 1) Or (iCustomPanel > UBound(gKSDataPortSettings)) Then Exit Sub
+    If (iSettingsPtr < 1) Or (iSettingsPtr > UBound(gKSDataPortSettings)) Then Exit Sub
     objPanel = gPanels(PanelNum)
-    objKSDataPortSettings = gKSDataPortSettings(iCustomPanel)
+    objKSDataPortSettings = gKSDataPortSettings(iSettingsPtr)
 
     'license check
     'this check only exists to force you to run with Keystroke
@@ -2443,16 +2443,16 @@ Module DigitalSignController
   Public Sub SetElementSize(ByVal OffSetX As Integer, ByVal OffsetY As Integer, _
                             ByVal ClientWidth As Integer, ByVal ClientHeight As Integer, _
                             ByVal Position As udtPosition, ByVal Margins As udtMargins, ByVal ctlControl As Control, ByVal Flags As Integer)
-    Dim iLimit As Boolean
+    Dim bLimit As Boolean
     Dim iValue As Integer
     Dim iMargin As Integer
     Dim iResult As Integer
 
-    iLimit = False
+    bLimit = False
     With Position.Left
       If .Units = enUnits.Percentage Then
         iValue = Fix(ClientWidth * .Value / 100.0)
-        iLimit = True
+        bLimit = True
       Else
         iValue = .Value
       End If
@@ -2469,10 +2469,10 @@ Module DigitalSignController
 
     ' Only percentage positions are kept from going left of the area. Pixel positions may be
     ' negative.
-    If iLimit AndAlso iResult < OffSetX Then iResult = OffSetX
+    If bLimit AndAlso iResult < OffSetX Then iResult = OffSetX
     ctlControl.Left = iResult
 
-    iLimit = False
+    bLimit = False
     With Position.Width
       If .Units = enUnits.Percentage Then
         iValue = Fix(ClientWidth * .Value / 100.0)
@@ -2486,7 +2486,7 @@ Module DigitalSignController
           iValue = iValue + 1
         End If
 
-        iLimit = True
+        bLimit = True
       Else
         iValue = .Value
       End If
@@ -2500,7 +2500,7 @@ Module DigitalSignController
     End With
 
     iResult = iValue - iMargin
-    If iLimit = True Then
+    If bLimit = True Then
       ' With Flags bit 1, the control's coordinates include the offset (for example the main form
       ' on a screen's working area), so the offset is removed before the check. A percentage size
       ' that would run past the area is cut to end at its edge.
@@ -2516,11 +2516,11 @@ Module DigitalSignController
     End If
     ctlControl.Width = iResult
 
-    iLimit = False
+    bLimit = False
     With Position.Top
       If .Units = enUnits.Percentage Then
         iValue = Fix(ClientHeight * .Value / 100.0)
-        iLimit = True
+        bLimit = True
       Else
         iValue = .Value
       End If
@@ -2534,10 +2534,10 @@ Module DigitalSignController
     End With
 
     iResult = OffsetY + iValue + iMargin
-    If iLimit AndAlso iResult < OffsetY Then iResult = OffsetY
+    If bLimit AndAlso iResult < OffsetY Then iResult = OffsetY
     ctlControl.Top = iResult
 
-    iLimit = False
+    bLimit = False
     With Position.Height
       If .Units = enUnits.Percentage Then
         iValue = Fix(ClientHeight * .Value / 100.0)
@@ -2548,7 +2548,7 @@ Module DigitalSignController
           iValue = iValue + 1
         End If
 
-        iLimit = True
+        bLimit = True
       Else
         iValue = .Value
       End If
@@ -2562,7 +2562,7 @@ Module DigitalSignController
     End With
 
     iResult = iValue - iMargin
-    If iLimit = True Then
+    If bLimit = True Then
       If (Flags And 1) <> 0 Then
         If (ctlControl.Top - OffsetY) + iResult - 1 > ClientHeight Then
           iResult = ClientHeight - (ctlControl.Top - OffsetY) + 1
