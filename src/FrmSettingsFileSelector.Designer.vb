@@ -32,9 +32,9 @@ Partial Class FrmSettingsFileSelector
         Me.scMain = New System.Windows.Forms.SplitContainer
         Me.lblDirectory = New System.Windows.Forms.Label
         Me.lbFileNames = New System.Windows.Forms.ListBox
-        Me.cmsFileSeletor = New System.Windows.Forms.ContextMenuStrip(Me.components)
+        Me.cmsFileSelector = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.EditFileToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.rtbDecription = New System.Windows.Forms.RichTextBox
+        Me.rtbDescription = New System.Windows.Forms.RichTextBox
         Me.lblFileName = New System.Windows.Forms.Label
         Me.pbScreenShot = New System.Windows.Forms.PictureBox
         Me.ToolTips = New System.Windows.Forms.ToolTip(Me.components)
@@ -43,7 +43,7 @@ Partial Class FrmSettingsFileSelector
         Me.scMain.Panel1.SuspendLayout()
         Me.scMain.Panel2.SuspendLayout()
         Me.scMain.SuspendLayout()
-        Me.cmsFileSeletor.SuspendLayout()
+        Me.cmsFileSelector.SuspendLayout()
         CType(Me.pbScreenShot, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
@@ -114,7 +114,7 @@ Partial Class FrmSettingsFileSelector
         '
         'scMain.Panel2
         '
-        Me.scMain.Panel2.Controls.Add(Me.rtbDecription)
+        Me.scMain.Panel2.Controls.Add(Me.rtbDescription)
         Me.scMain.Panel2.Controls.Add(Me.lblFileName)
         Me.scMain.Panel2.Controls.Add(Me.pbScreenShot)
         Me.scMain.Panel2.Margin = New System.Windows.Forms.Padding(10)
@@ -141,7 +141,7 @@ Partial Class FrmSettingsFileSelector
         Me.lbFileNames.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
                     Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.lbFileNames.ContextMenuStrip = Me.cmsFileSeletor
+        Me.lbFileNames.ContextMenuStrip = Me.cmsFileSelector
         Me.lbFileNames.Font = New System.Drawing.Font("Microsoft Sans Serif", 10.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lbFileNames.FormattingEnabled = True
         Me.lbFileNames.IntegralHeight = False
@@ -151,11 +151,11 @@ Partial Class FrmSettingsFileSelector
         Me.lbFileNames.Size = New System.Drawing.Size(359, 635)
         Me.lbFileNames.TabIndex = 6
         '
-        'cmsFileSeletor
+        'cmsFileSelector
         '
-        Me.cmsFileSeletor.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.EditFileToolStripMenuItem})
-        Me.cmsFileSeletor.Name = "cmsFileSeletor"
-        Me.cmsFileSeletor.Size = New System.Drawing.Size(153, 48)
+        Me.cmsFileSelector.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.EditFileToolStripMenuItem})
+        Me.cmsFileSelector.Name = "cmsFileSelector"
+        Me.cmsFileSelector.Size = New System.Drawing.Size(153, 48)
         '
         'EditFileToolStripMenuItem
         '
@@ -163,27 +163,27 @@ Partial Class FrmSettingsFileSelector
         Me.EditFileToolStripMenuItem.Size = New System.Drawing.Size(152, 22)
         Me.EditFileToolStripMenuItem.Text = "&Edit File"
         '
-        'rtbDecription
+        'rtbDescription
         '
-        Me.rtbDecription.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+        Me.rtbDescription.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.rtbDecription.BackColor = System.Drawing.SystemColors.Window
-        Me.rtbDecription.ContextMenuStrip = Me.cmsFileSeletor
-        Me.rtbDecription.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.rtbDecription.Location = New System.Drawing.Point(13, 51)
-        Me.rtbDecription.Margin = New System.Windows.Forms.Padding(3, 30, 3, 3)
-        Me.rtbDecription.Name = "rtbDecription"
-        Me.rtbDecription.ReadOnly = True
-        Me.rtbDecription.ScrollBars = System.Windows.Forms.RichTextBoxScrollBars.Vertical
-        Me.rtbDecription.Size = New System.Drawing.Size(587, 148)
-        Me.rtbDecription.TabIndex = 4
-        Me.rtbDecription.Text = "This is a description of what the settings will display."
+        Me.rtbDescription.BackColor = System.Drawing.SystemColors.Window
+        Me.rtbDescription.ContextMenuStrip = Me.cmsFileSelector
+        Me.rtbDescription.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.rtbDescription.Location = New System.Drawing.Point(13, 51)
+        Me.rtbDescription.Margin = New System.Windows.Forms.Padding(3, 30, 3, 3)
+        Me.rtbDescription.Name = "rtbDescription"
+        Me.rtbDescription.ReadOnly = True
+        Me.rtbDescription.ScrollBars = System.Windows.Forms.RichTextBoxScrollBars.Vertical
+        Me.rtbDescription.Size = New System.Drawing.Size(587, 148)
+        Me.rtbDescription.TabIndex = 4
+        Me.rtbDescription.Text = "This is a description of what the settings will display."
         '
         'lblFileName
         '
         Me.lblFileName.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.lblFileName.ContextMenuStrip = Me.cmsFileSeletor
+        Me.lblFileName.ContextMenuStrip = Me.cmsFileSelector
         Me.lblFileName.Font = New System.Drawing.Font("Microsoft Sans Serif", 10.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lblFileName.Location = New System.Drawing.Point(13, 8)
         Me.lblFileName.Margin = New System.Windows.Forms.Padding(0, 0, 0, 30)
@@ -199,7 +199,7 @@ Partial Class FrmSettingsFileSelector
                     Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.pbScreenShot.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
-        Me.pbScreenShot.ContextMenuStrip = Me.cmsFileSeletor
+        Me.pbScreenShot.ContextMenuStrip = Me.cmsFileSelector
         Me.pbScreenShot.Location = New System.Drawing.Point(13, 205)
         Me.pbScreenShot.Name = "pbScreenShot"
         Me.pbScreenShot.Size = New System.Drawing.Size(587, 481)
@@ -235,7 +235,7 @@ Partial Class FrmSettingsFileSelector
         Me.scMain.Panel1.ResumeLayout(False)
         Me.scMain.Panel2.ResumeLayout(False)
         Me.scMain.ResumeLayout(False)
-        Me.cmsFileSeletor.ResumeLayout(False)
+        Me.cmsFileSelector.ResumeLayout(False)
         CType(Me.pbScreenShot, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
 
@@ -245,13 +245,13 @@ Partial Class FrmSettingsFileSelector
     Friend WithEvents cmdOk As System.Windows.Forms.Button
     Friend WithEvents pnlTop As System.Windows.Forms.Panel
     Friend WithEvents scMain As System.Windows.Forms.SplitContainer
-    Friend WithEvents rtbDecription As System.Windows.Forms.RichTextBox
+    Friend WithEvents rtbDescription As System.Windows.Forms.RichTextBox
     Friend WithEvents lblFileName As System.Windows.Forms.Label
     Friend WithEvents pbScreenShot As System.Windows.Forms.PictureBox
     Friend WithEvents lblDirectory As System.Windows.Forms.Label
     Friend WithEvents lbFileNames As System.Windows.Forms.ListBox
     Friend WithEvents cmdCopy As System.Windows.Forms.Button
     Friend WithEvents ToolTips As System.Windows.Forms.ToolTip
-    Friend WithEvents cmsFileSeletor As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents cmsFileSelector As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents EditFileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
 End Class

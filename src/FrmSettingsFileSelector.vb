@@ -19,18 +19,18 @@ Public Class FrmSettingsFileSelector
         Dim iFile As Integer
         Dim TmpFileList(0) As String
         Dim OldFileName As String
-        Dim [iF] As Integer
+        Dim iNumFiles As Integer
 
         mSettingsDir = gProgDir & "Settings\"
         lblDirectory.Text = mSettingsDir
 
         GetXmlFiles(TmpFileList)
 
-        [iF] = UBound(TmpFileList)
+        iNumFiles = UBound(TmpFileList)
 
         With lbFileNames.Items
             .Clear()
-            For iFile = 1 To [iF]
+            For iFile = 1 To iNumFiles
                 .Add(TmpFileList(iFile))
             Next iFile
         End With
@@ -43,7 +43,7 @@ Public Class FrmSettingsFileSelector
             ' folder can be matched by name.
             If (mSettingsDir = gSettingsFileName.Substring(0, mSettingsDir.Length)) Then
                 OldFileName = FileNameOnly(gSettingsFileName)
-                For iFile = 1 To [iF]
+                For iFile = 1 To iNumFiles
                     If TmpFileList(iFile) = OldFileName Then
                         ' The list box skips the blank entry, so array index 3 is list index 2.
                         ' Setting it raises SelectedIndexChanged, which loads the description and
@@ -102,7 +102,7 @@ Public Class FrmSettingsFileSelector
 
         Dim files() As FileInfo
         Dim file As FileInfo
-        Dim [iF] As Integer
+        Dim iNumFiles As Integer
 
         files = dir.GetFiles("*.xml")
 
@@ -110,18 +110,18 @@ Public Class FrmSettingsFileSelector
         ' 1.
         ReDim FileList(files.GetLength(0))
 
-        [iF] = 0
+        iNumFiles = 0
         For Each file In files
             If (file.Name <> My.Application.Info.AssemblyName & ".XML") Then
 
-                [iF] = [iF] + 1
-                FileList([iF]) = file.Name
+                iNumFiles = iNumFiles + 1
+                FileList(iNumFiles) = file.Name
             End If
 
         Next file
 
         ' Remove excess array memory
-        ReDim Preserve FileList([iF])
+        ReDim Preserve FileList(iNumFiles)
 
     End Sub
 
@@ -172,9 +172,9 @@ Public Class FrmSettingsFileSelector
 
         Dim Description As String = GetXMLValue(oNav, "Description")
         If Description.Length > 0 Then
-            rtbDecription.Text = Description
+            rtbDescription.Text = Description
         Else
-            rtbDecription.Text = "(No Description in File)"
+            rtbDescription.Text = "(No Description in File)"
         End If
 
     End Sub
