@@ -129,11 +129,11 @@ Module Functions
     ''' BorderWidth 3 gives three nested rings. A BorderWidth of 0 or less draws nothing.
     ''' </summary>
     Sub PaintBorder(ByVal tControl As Control, ByVal BorderColor As Color, ByVal BorderWidth As Integer)
-        Dim ths As IntPtr = tControl.Handle
+        Dim hWnd As IntPtr = tControl.Handle
         Dim dc As IntPtr
         Dim g As Graphics
         Dim r As Rectangle
-        dc = GetWindowDC(ths)
+        dc = GetWindowDC(hWnd)
         g = Graphics.FromHdc(dc)
         r = New Rectangle(0, 0, tControl.Width, tControl.Height)
         Dim intCount As Integer
@@ -147,7 +147,7 @@ Module Functions
         g = Nothing
         ' A DC from GetWindowDC has to be released with ReleaseDC for the same window, or the
         ' DC leaks.
-        NativeMethods.ReleaseDC(ths, dc)
+        NativeMethods.ReleaseDC(hWnd, dc)
     End Sub
 
     ''' <summary>

@@ -67,9 +67,8 @@ Public Class KSListBox
     ''' </summary>
     Public Sub ShowItems()
         For line As Integer = 1 To mNumLblLines
-            Dim itemNum As Integer = line
             If line <= mNumItems Then
-                mlblLines(line).Text = mItemList(itemNum)
+                mlblLines(line).Text = mItemList(line)
             Else
                 mlblLines(line).Text = ""
             End If
