@@ -1812,9 +1812,7 @@ Module DigitalSignController
 
   Public Function CalcKSDataportFormula(ByRef FileText As String, ByRef HeaderSectionText As String, _
           ByRef LineItemSectionText As String, ByVal sFormula As String) As String
-    Dim sTemp As String
-    sTemp = ParseKSDataportFormula(FileText, HeaderSectionText, LineItemSectionText, sFormula)
-    Return CalcFormula(sTemp)
+    Return CalcFormula(ParseKSDataportFormula(FileText, HeaderSectionText, LineItemSectionText, sFormula))
   End Function
 
   ''' <summary>

@@ -720,9 +720,7 @@ Public Class FrmMain
     End Sub
 
     Private Sub tsmiEditFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiEditFile.Click
-        Dim FileName As String
-        FileName = gSettingsFileName
-        EditSettingsFile(FileName)
+        EditSettingsFile(gSettingsFileName)
     End Sub
     Private Sub tsmiReloadSettingsFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiReloadSettingsFile.Click
         ' Clears any pending request from the settings selector, since the current file is
